@@ -1,0 +1,12 @@
+namespace Galtarix.Mailroom.BatchEditing
+{
+  public struct DocumentDto
+  {
+    /// <summary>
+    /// Position of the document across the whole batch.
+    /// </summary>
+    public int GlobalIndex;
+    public string Filename;
+    public int PageCount;
+  }
+}
