@@ -57,6 +57,7 @@ Public Class dlgDateSelection
 #End Region
 
     Private Sub InternalShowHelp()
+        frmMain.ShowHelp(CONTEXTID)
     End Sub
     Private Sub btnHelp_Click(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles btnHelp.Click
         Me.InternalShowHelp()

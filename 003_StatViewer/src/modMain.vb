@@ -137,9 +137,9 @@ Module modMain
 
         ' Set up OEM, get rid of the splash screen and start the application
         Dim strAssemblyLocation As String = Assembly.GetExecutingAssembly.Location
-        ' For "C:\App\StatViewer.exe" this gives "C:\App", with no trailing backslash, so the file
-        ' names below start with "\".
-        Dim strExeLocation As String = strAssemblyLocation.Substring(0, strAssemblyLocation.LastIndexOf("\"c))
+        ' For "C:\App\StatViewer.exe" (or "/opt/App/StatViewer.exe") this gives "C:\App", with no
+        ' trailing separator, so the file names below start with "\".
+        Dim strExeLocation As String = strAssemblyLocation.Substring(0, strAssemblyLocation.LastIndexOfAny({"\"c, "/"c}))
 
         ' Check if Galtarix.OEM.Product.dll is present in this folder
         ' Note: This is only a precaution. Even if this file is missing, this can normally only occur in the following cases:

@@ -379,7 +379,7 @@ Module modStatistics
         Dim sFilePath As String = System.Reflection.Assembly.GetExecutingAssembly().Location
 
         'Now we have to cut off the Filename so that we have just the path left
-        sFilePath = sFilePath.Substring(0, sFilePath.LastIndexOf("\") + 1)
+        sFilePath = sFilePath.Substring(0, sFilePath.LastIndexOfAny({"\"c, "/"c}) + 1)
         ' The two-letter language of the current culture picks the subfolder. For example, "de"
         ' gives Reports\de\AccuracyByBatch.rpt, with Reports\AccuracyByBatch.rpt as the fallback.
         Dim language As String = Threading.Thread.CurrentThread.CurrentCulture.TwoLetterISOLanguageName
