@@ -3,11 +3,7 @@ Imports Galtarix.Cascade.Project
 Imports Galtarix.Mailroom.Common.DbLookup
 Imports Galtarix.Validation
 
-''' <summary>
-''' This is the same value as CLASS_ID. Change both together or neither.
-''' </summary>
-<Guid("167FA3AE-3CB0-4ae9-8136-49011B9DD853")>
-<ClassInterface(ClassInterfaceType.None)>
+' ComClass gives the class CLASS_ID as its GUID and INTERFACE_ID for its class interface.
 <ComClass(DBLookupFuzzy.CLASS_ID, DBLookupFuzzy.INTERFACE_ID)>
 Public Class DBLookupFuzzy
 
