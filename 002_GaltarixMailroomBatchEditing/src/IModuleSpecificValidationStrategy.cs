@@ -1,5 +1,6 @@
 using Galtarix.Cascade.Project;
 using Galtarix.Cascade.XDoc;
+using CscXFolder = Galtarix.Cascade.XDoc.CscXFolder;
 
 namespace Galtarix.Mailroom.BatchEditing
 {

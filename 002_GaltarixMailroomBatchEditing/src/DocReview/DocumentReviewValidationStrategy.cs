@@ -2,6 +2,7 @@ using Galtarix.Cascade.Extensions;
 using Galtarix.Cascade.Project;
 using Galtarix.Cascade.XDoc;
 using Galtarix.Mailroom.Logger;
+using CscXFolder = Galtarix.Cascade.XDoc.CscXFolder;
 
 namespace Galtarix.Mailroom.BatchEditing.DocReview
 {

@@ -180,7 +180,7 @@ namespace Galtarix.Mailroom.BatchEditing.Templates
             xDocInfo.UnloadDocument();
         }
 
-        protected void ExecuteWithStartEndDebugLog(Action action, string className, string functionName, string message)
+        protected void ExecuteWithStartEndDebugLog(System.Action action, string className, string functionName, string message)
         {
             BatchLogger.LogDebug(className, functionName, message, MethodStartEnd.Start);
             // The End entry is written even when the action throws, so Start and End entries stay

@@ -47,9 +47,9 @@ namespace Galtarix.Mailroom.BatchEditing.Templates
         }
 
         protected bool Execute(CscXDocInfo xDocInfo, CscXFolder toXFolder,
-            int toIndexInFolder, Action copyDocumentAction,
+            int toIndexInFolder, System.Action copyDocumentAction,
             Action<CscXDocInfo, string> classifyDocumentAction,
-            Action undoCopyDocumentAction, bool validate)
+            System.Action undoCopyDocumentAction, bool validate)
         {
             // The handler and the project script may both replace this name; empty means the copy
             // keeps its class.

@@ -66,8 +66,8 @@ namespace Galtarix.Mailroom.BatchEditing.Templates
             int fromPageIndex,
             CscXDocInfo toXDocInfo,
             int toPageIndex,
-            Action copyPageAction,
-            Action undoCopyPageAction,
+            System.Action copyPageAction,
+            System.Action undoCopyPageAction,
             bool validate)
         {
             // A failed check returns false without raising any event, so handlers only ever see

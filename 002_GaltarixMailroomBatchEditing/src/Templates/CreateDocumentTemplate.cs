@@ -3,6 +3,8 @@ using Galtarix.Cascade.Project;
 using Galtarix.Cascade.XDoc;
 using System;
 using System.Collections.Generic;
+using CscXDocInfo = Galtarix.Cascade.XDoc.CscXDocInfo;
+using CscXFolder = Galtarix.Cascade.XDoc.CscXFolder;
 
 namespace Galtarix.Mailroom.BatchEditing.Templates
 {
@@ -313,6 +315,7 @@ namespace Galtarix.Mailroom.BatchEditing.Templates
                 if (document.GlobalIndex >= localCreatedXDocInfo.GlobalIndex)
                 {
                     document.GlobalIndex++;
+                    pages[i] = new PageDto { Index = pages[i].Index, Filename = pages[i].Filename, Document = document };
                 }
             }
         }

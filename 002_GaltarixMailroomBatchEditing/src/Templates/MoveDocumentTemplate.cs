@@ -3,6 +3,8 @@ using Galtarix.Cascade.Extensions;
 using Galtarix.Cascade.Project;
 using Galtarix.Cascade.XDoc;
 using Galtarix.Mailroom.Logger;
+using CscXDocInfo = Galtarix.Cascade.XDoc.CscXDocInfo;
+using CscXFolder = Galtarix.Cascade.XDoc.CscXFolder;
 
 namespace Galtarix.Mailroom.BatchEditing.Templates
 {

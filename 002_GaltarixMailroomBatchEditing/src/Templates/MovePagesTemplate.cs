@@ -4,6 +4,7 @@ using Galtarix.Cascade.Extensions;
 using Galtarix.Cascade.Project;
 using Galtarix.Cascade.XDoc;
 using Galtarix.Mailroom.Logger;
+using CscXDocInfo = Galtarix.Cascade.XDoc.CscXDocInfo;
 
 namespace Galtarix.Mailroom.BatchEditing.Templates
 {

@@ -40,7 +40,7 @@ namespace Galtarix.Mailroom.BatchEditing.Validation
          Execute
             (CscXDocInfo xDocInfo, string newClassName)
       {
-         return Execute(xDocInfo, newClassName, bConsiderSuggested: false, bConsiderConfident: false);
+         return Execute(xDocInfo, newClassName, isClassSuggested: false, isClassConfident: false);
       }
    }
 }

@@ -25,7 +25,7 @@ namespace Galtarix.Mailroom.BatchEditing.Validation
       public bool Execute(CscXDocInfo xDocInfo, CscXFolder toXFolder, int toIndexInFolder)
       {
          return Execute(xDocInfo, toXFolder, toIndexInFolder,
-            copyAction: () =>
+            copyDocumentAction: () =>
             {
                // A copy inside the same folder uses the single-folder call; otherwise the source
                // and target folders are both passed.
@@ -49,18 +49,18 @@ namespace Galtarix.Mailroom.BatchEditing.Validation
                   );
                }
             },
-            copyClassAction: (docInfo, className) =>
+            classifyDocumentAction: (docInfo, className) =>
             {
                // Used by the template to give the copy the original's class through the validation
                // class change.
                _cscScriptBatch.ChangeClassValidation((Galtarix.Cascade.Project.CscXDocInfo)docInfo, className);
             },
-            deleteDocumentAction: () =>
+            undoCopyDocumentAction: () =>
             {
                // Used by the template to roll back by deleting the copy at its target position.
                _cscScriptBatch.DeleteDocument((Galtarix.Cascade.Project.CscXFolder)toXFolder, toIndexInFolder);
             },
-            bTopLevel: true);
+            validate: true);
       }
    }
 }

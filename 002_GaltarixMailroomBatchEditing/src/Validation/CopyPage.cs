@@ -26,7 +26,7 @@ namespace Galtarix.Mailroom.BatchEditing.Validation
          (CscXDocInfo fromXDocInfo, int fromPageIndex, CscXDocInfo toXDocInfo, int toPageIndex)
       {
          return Execute(fromXDocInfo, fromPageIndex, toXDocInfo, toPageIndex,
-            copyAction: () =>
+            copyPageAction: () =>
             {
                // Both documents are compared by global index; if they match, the single-document
                // call is used with the target as source.
@@ -50,13 +50,13 @@ namespace Galtarix.Mailroom.BatchEditing.Validation
                   );
                }
             },
-            deletePageAction: () =>
+            undoCopyPageAction: () =>
             {
                // Used by the template to roll back by deleting the copied page at its target
                // position.
                _cscScriptBatch.DeletePage((Galtarix.Cascade.Project.CscXDocInfo)toXDocInfo, toPageIndex);
             },
-            bTopLevel: true);
+            validate: true);
       }
 
       /// <summary>

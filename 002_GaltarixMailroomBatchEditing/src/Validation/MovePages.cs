@@ -26,7 +26,7 @@ namespace Galtarix.Mailroom.BatchEditing.Validation
       {
          // The template supplies each page's target index, as pages shift after every move.
          return Execute(fromXDocInfo, fromPageIndexes, toXDocInfo, toPageIndex,
-            onePageActionDelegate:
+            movePage:
                (fromPageIndex, localToPageIndex) =>
                   _movePage.Execute(fromXDocInfo, fromPageIndex, toXDocInfo, localToPageIndex),
             movedPageCount: out movedPageCount);

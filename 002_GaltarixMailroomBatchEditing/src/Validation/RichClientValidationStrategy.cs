@@ -28,7 +28,7 @@ namespace Galtarix.Mailroom.BatchEditing.Validation
          bool
             bIsValid = extractionClass.Validate(xDocument);
 
-         if(bIsValid)
+         if(!bIsValid)
             xDocInfo.MarkDocumentAsInvalid();
 
          CscXFolder
