@@ -72,7 +72,7 @@ Public Class ctlReportAccuracyByGroup
             ' The "All" entry and an empty name both leave sWhere as Nothing, so every field is
             ' reported.
             If sFieldName <> m_sAll And Len(sFieldName) > 0 Then
-                sWhere = " WHERE V_REP_GroupAccuracyFieldCount.FieldName = '" + sFieldName + "'"
+                sWhere = " WHERE V_REP_GroupAccuracyFieldCount.FieldName = '" + Replace(sFieldName, "'", "''") + "'"
             End If
             ' The format holds a {0} slot, and Nothing fills it with an empty string. For "Amount"
             ' it gets " WHERE V_REP_GroupAccuracyFieldCount.FieldName = 'Amount'".

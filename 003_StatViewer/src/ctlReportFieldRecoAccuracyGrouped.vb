@@ -110,7 +110,7 @@ Public Class ctlReportFieldRecoAccuracyGrouped
                 sCondition = " WHERE "
             End If
 
-            sCondition &= "[FieldName] = '" & sCBOField & "' "
+            sCondition &= "[FieldName] = '" & Replace(sCBOField, "'", "''") & "' "
         End If
 
         ' The SQL from GetSQL takes the whole condition as placeholder {0}.
