@@ -63,7 +63,7 @@ namespace Galtarix.Mailroom.BatchEditing.Tests
             Assert.Equal("scan scan", _b.Layout());
 
             var error = Assert.Throws<Exception>(() => addDocument.Execute(new[] { Png(folder, "p"), pdf }, _b.Root, 1));
-            Assert.Equal(Resources.Error_NonSupportedExtensionsNotAllowed, error.Message);
+            Assert.Equal(string.Format(Resources.Error_NonSupportedExtensionsNotAllowed, pdf), error.Message);
             Assert.Equal("scan scan", _b.Layout());
         }
 

@@ -267,7 +267,7 @@ namespace Galtarix.Mailroom.BatchEditing.Templates
                 // Any non-image file, such as a PDF after an image, fails the whole count.
                 if (!SupportedFileExtensions.IsImageExtension(ext))
                 {
-                    throw new Exception(Resources.Error_NonSupportedExtensionsNotAllowed);
+                    throw new Exception(String.Format(Resources.Error_NonSupportedExtensionsNotAllowed, srcFilename));
                 }
                 var img = new CscImageClass();
                 img.Load(srcFilename, 0);
