@@ -42,6 +42,16 @@ Public Class RuleTests
     End Sub
 
     <Fact>
+    Public Sub MonthYearDialogShowsTheStoredMonthAndKeepsItOnOK()
+        Using oSelection As New ctlMonthYearSelection
+            Dim sShown As String = Nothing
+            Answer(Of dlgMonthYearSelection)(Sub(d) sShown = d.uneMonth.Text & "/" & d.uneYear.Text, Sub() oSelection.chkFrom.Checked = True)
+            Assert.Equal(Now.Month & "/" & Now.Year, sShown)
+            Assert.Equal({Now.Month, Now.Year}, {oSelection.FromMonth, oSelection.FromYear})
+        End Using
+    End Sub
+
+    <Fact>
     Public Sub ServerDatabaseFiltersDatesInItsOwnSyntax()
         ' The folder reports take the Access syntax (#...#), a database with a catalog CONVERT(DATETIME, ..., 101).
         Dim oConnection As Object = OpenStatDB(True)

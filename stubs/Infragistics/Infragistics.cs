@@ -99,18 +99,23 @@ namespace Infragistics.Win.UltraWinEditors
         void ISupportInitialize.EndInit() { }
     }
 
-    public class UltraNumericEditor : NumericUpDown
+    public class UltraNumericEditor : NumericUpDown, ISupportInitialize
     {
+        // Bounds set while the control initialises clamp Value but raise no ValueChanged.
+        private bool m_bInit;
+        void ISupportInitialize.BeginInit() { m_bInit = true; }
+        void ISupportInitialize.EndInit() { m_bInit = false; }
+        protected override void OnValueChanged(EventArgs e) { if (!m_bInit) base.OnValueChanged(e); }
         public object MinValue { get { return Minimum; } set { Minimum = Convert.ToDecimal(value); } }
         public object MaxValue { get { return Maximum; } set { Maximum = Convert.ToDecimal(value); } }
         public string MaskInput { get; set; }
         public char PromptChar { get; set; }
         public ButtonDisplayStyle SpinButtonDisplayStyle { get; set; }
-        // Text set by code becomes the Value when it is a number within the bounds.
+        // Text set by code becomes the Value when it is a number within the bounds, and shows.
         public override string Text
         {
             get { return base.Text; }
-            set { decimal d; if (decimal.TryParse(value, out d) && d >= Minimum && d <= Maximum) Value = d; else base.Text = value; }
+            set { decimal d; if (decimal.TryParse(value, out d) && d >= Minimum && d <= Maximum) Value = d; base.Text = value; }
         }
     }
 
