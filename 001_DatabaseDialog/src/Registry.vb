@@ -4,14 +4,14 @@ Imports Microsoft.VisualBasic.Strings
 Friend Class Registry
 
     Private Structure GUID
-        Friend Bytes As Byte()
+        <MarshalAs(UnmanagedType.ByValArray, SizeConst:=16)> Friend Bytes As Byte()
     End Structure
 
 
 
-    Private Declare Function CoCreateGuid Lib "OLE32.dll" (ByVal tGUID As GUID) As Integer
+    Private Declare Function CoCreateGuid Lib "OLE32.dll" (ByRef tGUID As GUID) As Integer
     ' '' note : you can use UUIDGEN.EXE in the PlatformSDK\bin folder to create those GUIDs for you ' '' too :-)
-    Private Declare Function StringFromGUID2 Lib "OLE32.dll" (ByVal tGUID As GUID, ByVal lpszString As String, ByVal lMax As Integer) As Integer
+    Private Declare Unicode Function StringFromGUID2 Lib "OLE32.dll" (ByRef tGUID As GUID, ByVal lpszString As String, ByVal lMax As Integer) As Integer
 
 
     Friend Shared Function CreateGUIDStr() As String
@@ -20,14 +20,14 @@ Friend Class Registry
         Dim StrG As String
         ' A braced GUID is 38 characters plus the terminating null, so a successful
         ' StringFromGUID2 call returns 39 and Left keeps 38. The 78-character buffer is more
-        ' than that call needs.
+        ' than that call needs; it is passed as Unicode, the text StringFromGUID2 writes.
         ReDim tGuid.Bytes(15)
         StrG = Space(78)
         CoCreateGuid(tGuid)
         Dim lresult As Integer = StringFromGUID2(tGuid, StrG, Len(StrG))
         ' The count StringFromGUID2 returns includes the terminating null, which is why one is
         ' subtracted.
-        str = Left(StrConv(StrG, vbWide), lresult - 1)
+        str = Left(StrG, lresult - 1)
 
         Return str
     End Function

@@ -37,10 +37,15 @@ namespace Galtarix.Mailroom.BatchEditing
                 this.ObjectType = objectType;
                 this.ClipboardObject = copiedObject;
 
-                // Action becomes Copy only when an object was supplied.
+                // Action becomes Copy only when an object was supplied; without one the clipboard
+                // is emptied.
                 if (this.ClipboardObject != null)
                 {
                     this.Action = Action.Copy;
+                }
+                else
+                {
+                    Clear();
                 }
             }
         }
@@ -60,6 +65,12 @@ namespace Galtarix.Mailroom.BatchEditing
                 if (cutObject != null)
                 {
                     this.ClipboardObject = cutObject;
+                }
+                else
+                {
+                    // Without an object nothing is held, so no earlier object stays under the new
+                    // type.
+                    Clear();
                 }
             }
         }

@@ -169,6 +169,8 @@ namespace Galtarix.Mailroom.BatchEditing.Tests
             _b.ScriptCancels("Batch_BeforeCreateDocumentMovingPage");
 
             Assert.False(createDocument.Execute(_b.Root, pages, ref created));
+            _b.Project.Script = (name, args) => { if (name == "Batch_BeforeCreateDocument") throw new InvalidOperationException("script failed"); };
+            Assert.Throws<InvalidOperationException>(() => createDocument.Execute(_b.Root, pages, ref created));
 
             Assert.Equal("a1 a2", _b.Layout());
             _b.Mask("Invoice");
@@ -238,14 +240,14 @@ namespace Galtarix.Mailroom.BatchEditing.Tests
             createFolder.AfterCreateFolder += f => _b.Seen.Add($"created level {f.Level}");
 
             Assert.True(createFolder.Execute(new List<CscXDocInfo> { a, c }, out int globalIndex));
-            Assert.Equal("b1|{c1|a1}", _b.Layout());
+            Assert.Equal("b1|{a1|c1}", _b.Layout());
             var created = _b.Root.GetFolderByGlobalIndex(globalIndex);
             Assert.Same(_b.Root.Folders[0], created);
             Assert.True(created.Fields.ContainsKey("Customer"));
             Assert.True(created.Valid);
 
             Assert.True(createFolder.Execute(created, out globalIndex));
-            Assert.Equal("b1|{c1|a1|{}}", _b.Layout());
+            Assert.Equal("b1|{a1|c1|{}}", _b.Layout());
             Assert.Equal(2, globalIndex);
             Assert.Equal(new[] { "created level 1", "created level 2" }, _b.Seen);
         }

@@ -93,11 +93,12 @@ namespace Galtarix.Mailroom.BatchEditing.Tests
             var deletePage = new DeletePage(_b.Project, Rich);
             deletePage.RenameXDocument += (CscXDocInfo d, ref string name) => _b.Seen.Add(d.FileName + " as " + name);
             deletePage.DeleteXDocument += (name, operation, info) => _b.Seen.Add($"delete {name} {operation} {info}");
+            deletePage.ClearClipboard += (operation, objectType) => _b.Seen.Add($"clear {operation} {objectType}");
 
             Assert.True(deletePage.Execute(doc, 0));
 
             Assert.Equal("a2", _b.Layout());
-            Assert.Equal(new[] { "a1.xdc as a2.xdc", "delete a1.xdc Delete Page" }, _b.Seen);
+            Assert.Equal(new[] { "clear Delete Page", "a1.xdc as a2.xdc", "delete a1.xdc Delete Page" }, _b.Seen);
             Assert.True(doc.Valid);
             var error = Assert.Throws<Exception>(() => deletePage.Execute(doc, 0));
             Assert.Equal(Resources.Error_DeletePageNotSupportedForPageCountOfOne, error.Message);

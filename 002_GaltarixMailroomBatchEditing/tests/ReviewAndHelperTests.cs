@@ -110,6 +110,10 @@ namespace Galtarix.Mailroom.BatchEditing.Tests
 
             clipboard.Cut(ObjectType.Batch, _b.Root);
             Assert.Equal(Action.None, clipboard.Action);
+
+            clipboard.Copy(ObjectType.Document, "document");
+            clipboard.Cut(ObjectType.Folder, null);
+            Assert.False(clipboard.CanPaste(ObjectType.Batch));
         }
 
         [Fact]

@@ -78,9 +78,7 @@ namespace Galtarix.Mailroom.BatchEditing.Templates
         {
             if (handler != null)
             {
-                // The handler always receives ObjectType.Document, whatever objectType the caller
-                // passed.
-                handler(operation, ObjectType.Document);
+                handler(operation, objectType);
             }
         }
 

@@ -74,9 +74,10 @@ namespace Galtarix.Mailroom.BatchEditing.Templates
                 return false;
             }
 
-            // An empty name or one with no class in the project returns false with nothing
-            // changed.
+            // An empty name, the document's own class (a handler or the script may have renamed
+            // it to that) or one with no class in the project returns false with nothing changed.
             if (string.IsNullOrEmpty(newClassName) ||
+                newClassName == ((ICscXDocInfo)xDocInfo).ExtractionClass ||
                 _cscProject.get_ClassByName(newClassName) == null)
             {
                 return false;

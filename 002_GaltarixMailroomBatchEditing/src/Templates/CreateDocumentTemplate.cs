@@ -139,7 +139,16 @@ namespace Galtarix.Mailroom.BatchEditing.Templates
             }
             // The project script runs even when no handler is attached, and sees the class name a
             // handler may have changed.
-            rootXFolder.ExecuteWithFolderAccessDenied(() => { RaiseEventBeforeCreateDocument(localCreatedXDocInfo, totalPageCount, ref suggestedClassName, ref cancel); });
+            try
+            {
+                rootXFolder.ExecuteWithFolderAccessDenied(() => { RaiseEventBeforeCreateDocument(localCreatedXDocInfo, totalPageCount, ref suggestedClassName, ref cancel); });
+            }
+            catch
+            {
+                // A failing script leaves no empty document behind.
+                rootXFolder.ExecuteWithFullFolderAccess(() => { firstXDocInfo.ParentFolder.DocInfos.Remove(localCreatedXDocInfo.IndexInFolder); });
+                throw;
+            }
 
             if (cancel)
             {
@@ -172,7 +181,15 @@ namespace Galtarix.Mailroom.BatchEditing.Templates
                     }
                 }
 
-                rootXFolder.ExecuteWithFolderAccessDenied(() => { RaiseEventBeforeCreateDocumentMovingPage(localCreatedXDocInfo, localPageIndex, fromXDocInfo, pages[localPageIndex].Index, ref cancel); });
+                try
+                {
+                    rootXFolder.ExecuteWithFolderAccessDenied(() => { RaiseEventBeforeCreateDocumentMovingPage(localCreatedXDocInfo, localPageIndex, fromXDocInfo, pages[localPageIndex].Index, ref cancel); });
+                }
+                catch
+                {
+                    rootXFolder.ExecuteWithFullFolderAccess(() => { firstXDocInfo.ParentFolder.DocInfos.Remove(localCreatedXDocInfo.IndexInFolder); });
+                    throw;
+                }
 
                 if (cancel)
                 {
@@ -336,7 +353,8 @@ namespace Galtarix.Mailroom.BatchEditing.Templates
                 {
                     Logger.BatchLogger.LogError(_className, nameof(RaiseEventBeforeCreateDocument), exception.Message);
                     // Unlike the moving-page hook, a script failure here is not turned into a
-                    // cancel; it is rethrown before any page moved.
+                    // cancel; it is rethrown before any page moved, and Execute removes the new
+                    // document.
                     throw;
                 }
             }, _className, nameof(RaiseEventBeforeCreateDocument), "Project script event: Batch_BeforeCreateDocument");

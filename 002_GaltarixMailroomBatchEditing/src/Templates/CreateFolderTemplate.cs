@@ -167,12 +167,13 @@ namespace Galtarix.Mailroom.BatchEditing.Templates
 
             newFolderGlobalIndex = newXFolder.GlobalIndex;
 
+            int targetDocIndex = 0;
             foreach (var xDocInfo in xDocInfos)
             {
-                // Each document goes to position 0, so the new folder holds them in reverse list
-                // order. The source index is read at move time, after earlier moves may have
-                // shifted it.
-                scriptBatch.MoveDocumentTo(xDocInfo.ParentFolder, xDocInfo.IndexInFolder, newXFolder, 0);
+                // Each document goes to its position in the list, the target index that the
+                // before-events announced. The source index is read at move time, after earlier
+                // moves may have shifted it.
+                scriptBatch.MoveDocumentTo(xDocInfo.ParentFolder, xDocInfo.IndexInFolder, newXFolder, targetDocIndex++);
             }
 
             _validationStrategy.ValidateFolderBottomUp(_cscProject, rootXFolder, newXFolder);

@@ -128,6 +128,8 @@ namespace Galtarix.Mailroom.BatchEditing.Templates
                     }
 
                 }), _className, nameof(Execute), actionMessage);
+                // The message is set inside the action, so it is logged once the move is done.
+                BatchLogger.LogDebug(_className, nameof(Execute), actionMessage);
 
                 _validationStrategy.ValidateBatch(_cscProject, rootXFolder);
 

@@ -95,8 +95,8 @@ namespace Galtarix.Mailroom.BatchEditing.Templates
                 return false;
             }
 
-            // The clipboard is cleared as a folder delete only after cancellation is ruled out.
-            FireClearClipboardEvent(ClearClipboard, Operation.Delete, ObjectType.Folder);
+            // The clipboard is cleared as a folder move only after cancellation is ruled out.
+            FireClearClipboardEvent(ClearClipboard, Operation.Move, ObjectType.Folder);
 
             try
             {
@@ -122,6 +122,8 @@ namespace Galtarix.Mailroom.BatchEditing.Templates
                     }
 
                 }), _className, nameof(Execute), actionMessage);
+                // The message is set inside the action, so it is logged once the move is done.
+                BatchLogger.LogDebug(_className, nameof(Execute), actionMessage);
 
                 // Validation comes before the after-handlers and before the save.
                 _validationStrategy.ValidateBatch(_cscProject, rootXFolder);

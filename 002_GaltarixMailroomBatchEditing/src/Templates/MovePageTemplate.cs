@@ -263,8 +263,8 @@ namespace Galtarix.Mailroom.BatchEditing.Templates
                 var message = string.Empty;
                 bool fromDocumentDeleted = false;
                 // The message is captured by reference and only assigned inside the action, so the
-                // debug log receives the value it had when the call was made, which is an empty
-                // string.
+                // start/end debug log receives the empty string it had when the call was made; the
+                // message itself is logged once the move is done.
                 ExecuteWithStartEndDebugLog(() =>
                 {
                     rootXFolder.ExecuteWithFullFolderAccess(() =>
@@ -311,6 +311,7 @@ namespace Galtarix.Mailroom.BatchEditing.Templates
                         }
                     });
                 }, _className, "Execute", message);
+                BatchLogger.LogDebug(_className, "Execute", message, MethodStartEnd.Without, false);
 
                 // The first page of a document gives it its name, so losing page 0 asks for a
                 // rename. This is skipped when the source document was merged away, because it no
