@@ -122,8 +122,8 @@ Public Class ctlMonthYearSelection
                     m_bSkipEvents = False
                 Else
                     ' chkFrom is already checked here, so the order is tested only when To is also
-                    ' in use. On rejection the box stays checked and the previous From value is
-                    ' kept.
+                    ' in use. On rejection the box is unchecked again, as on Cancel, and the
+                    ' previous From value is kept.
                     If CheckMonthYear(nMonth, nYear, m_nToMonth, m_nToYear) Then
                         m_nFromYear = nYear
                         m_nFromMonth = nMonth
@@ -131,6 +131,9 @@ Public Class ctlMonthYearSelection
                         RaiseEvent MonthYearChanged()
                     Else
                         MessageBox.Show(m_oResMgr.GetString("Msg_Info_FromDateBeforeToDate"), m_IOEM.MsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Information)
+                        m_bSkipEvents = True
+                        chkFrom.Checked = False
+                        m_bSkipEvents = False
                     End If
                 End If
             Else
@@ -166,6 +169,9 @@ Public Class ctlMonthYearSelection
                         RaiseEvent MonthYearChanged()
                     Else
                         MessageBox.Show(m_oResMgr.GetString("Msg_Info_ToDateBeforeFromDate"), m_IOEM.MsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Information)
+                        m_bSkipEvents = True
+                        chkTo.Checked = False
+                        m_bSkipEvents = False
                     End If
                 End If
             Else

@@ -100,6 +100,7 @@ Public Class ctlReportAccuracyByBatch
             End Try
 
             If Not oReport Is Nothing Then
+                If Me.CrystalReportViewer1.ReportSource IsNot Nothing Then CType(Me.CrystalReportViewer1.ReportSource, IDisposable).Dispose()
                 Me.CrystalReportViewer1.ReportSource = oReport
             End If
 
@@ -143,7 +144,7 @@ Public Class ctlReportAccuracyByBatch
                     End While
                 End If
             Catch ex As Exception
-
+                MessageBox.Show(ex.Message, m_IOEM.MsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Error)
             Finally
                 oReader.Close()
             End Try

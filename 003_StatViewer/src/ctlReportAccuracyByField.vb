@@ -102,6 +102,7 @@ Public Class ctlReportAccuracyByField
 
             ' A Nothing result likewise leaves the previous report in place.
             If rptDoc Is Nothing = False Then
+                If Me.CrystalReportViewer1.ReportSource IsNot Nothing Then CType(Me.CrystalReportViewer1.ReportSource, IDisposable).Dispose()
                 Me.CrystalReportViewer1.ReportSource = rptDoc
             End If
 
@@ -134,7 +135,7 @@ Public Class ctlReportAccuracyByField
             Dim sSQL As String = "SELECT [T_ProjectField].[FieldName] FROM [T_ProjectField];"
             oCommand.CommandText = sSQL
             oCommand.Connection = oConnection
-            ' Errors from opening the reader reach the caller; errors while reading are ignored
+            ' Errors from opening the reader reach the caller; errors while reading are shown
             ' and leave a partial list.
             Dim oReader As OleDbDataReader = oCommand.ExecuteReader(CommandBehavior.Default)
 
@@ -145,7 +146,7 @@ Public Class ctlReportAccuracyByField
                     Loop
                 End If
             Catch Ex As Exception
-                'nothing to do
+                MessageBox.Show(Ex.Message, m_IOEM.MsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Error)
             Finally
                 oReader.Close()
             End Try

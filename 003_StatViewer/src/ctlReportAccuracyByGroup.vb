@@ -86,6 +86,7 @@ Public Class ctlReportAccuracyByGroup
                 ' On failure the viewer keeps the report it already shows.
                 Exit Sub
             End Try
+            If Not (oReport Is Nothing) AndAlso CrystalReportViewer1.ReportSource IsNot Nothing Then CType(CrystalReportViewer1.ReportSource, IDisposable).Dispose()
             If Not (oReport Is Nothing) Then CrystalReportViewer1.ReportSource = oReport
 
         Catch ex As Exception
@@ -125,10 +126,10 @@ Public Class ctlReportAccuracyByGroup
                     Loop
                 End If
             Catch ex As Exception
-                ' Do nothing
+                MessageBox.Show(ex.Message, m_IOEM.MsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Error)
             Finally
                 ' Closing the reader frees the connection for later commands. Read errors are
-                ' ignored and keep the names added so far.
+                ' shown and keep the names added so far.
                 oReader.Close()
             End Try
 

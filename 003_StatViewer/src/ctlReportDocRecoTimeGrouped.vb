@@ -77,6 +77,7 @@ Public Class ctlReportDocRecoTimeGrouped
 
             'setup the report with the sql
             Dim report As CrystalDecisions.CrystalReports.Engine.ReportDocument = SetupReport(m_oConnection, eReportType.ReportH_DocRecoTimeGrouped, sSQL)
+            If CrystalReportViewer1.ReportSource IsNot Nothing Then CType(CrystalReportViewer1.ReportSource, IDisposable).Dispose()
             ' assign the document to the viewer
             CrystalReportViewer1.ReportSource = report
 

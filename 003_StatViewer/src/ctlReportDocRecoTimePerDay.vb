@@ -123,6 +123,7 @@ Public Class ctlReportDocRecoTimePerDay
 
             ' A Nothing result also leaves the previous report in place.
             If oReport IsNot Nothing Then
+                If CrystalReportViewer1.ReportSource IsNot Nothing Then CType(CrystalReportViewer1.ReportSource, IDisposable).Dispose()
                 CrystalReportViewer1.ReportSource = oReport
             End If
         Catch e As Exception

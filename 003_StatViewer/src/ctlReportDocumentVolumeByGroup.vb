@@ -42,11 +42,11 @@ Public Class ctlReportDocumentVolumeByGroup
         Try
             Dim strSql As String
             Dim oReport As CrystalDecisions.CrystalReports.Engine.ReportDocument
+            ' The previous connection's report is dropped first, so a failed setup shows none.
+            CrystalReportViewer1.ReportSource = Nothing
             'Load the report
             strSql = GetSQL(eReportType.ReportA_DocumentVolumeByGroup)
             oReport = SetupReport(oConnection, eReportType.ReportA_DocumentVolumeByGroup, strSql)
-            ' If SetupReport returns Nothing, the report already in the viewer stays shown instead
-            ' of being cleared.
             If Not oReport Is Nothing Then
                 CrystalReportViewer1.ReportSource = oReport
             End If

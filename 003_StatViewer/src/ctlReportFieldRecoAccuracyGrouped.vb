@@ -93,6 +93,7 @@ Public Class ctlReportFieldRecoAccuracyGrouped
             sSQL = GetSQL(eReportType.ReportH_FieldRecoAccuracyGrouped)
         Catch ex As Exception
             MessageBox.Show(ex.Message, m_IOEM.MsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Error)
+            Exit Sub
         End Try
 
         sCBOField = cboField.Text
@@ -126,6 +127,7 @@ Public Class ctlReportFieldRecoAccuracyGrouped
 
         ' If no document comes back, the previous report stays displayed.
         If oReportDocument IsNot Nothing Then
+            If CrystalReportViewer1.ReportSource IsNot Nothing Then CType(CrystalReportViewer1.ReportSource, IDisposable).Dispose()
             CrystalReportViewer1.ReportSource = oReportDocument
         End If
     End Sub
@@ -168,7 +170,7 @@ Public Class ctlReportFieldRecoAccuracyGrouped
             oCommand.Connection = oConnection
 
             oReader = oCommand.ExecuteReader(CommandBehavior.Default)
-            ' A failure while reading is ignored and leaves the names read so far in the list.
+            ' A failure while reading is shown and leaves the names read so far in the list.
             Try
                 If oReader.HasRows = True Then
                     Do While oReader.Read()
@@ -176,6 +178,7 @@ Public Class ctlReportFieldRecoAccuracyGrouped
                     Loop
                 End If
             Catch ex As Exception
+                MessageBox.Show(ex.Message, m_IOEM.MsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Error)
             Finally
                 ' The reader must be closed so the shared connection can run the report query.
                 oReader.Close()

@@ -201,6 +201,7 @@ Public Class ctlReportFieldRecoAccuracyPerDay
 
             ' A Nothing result also leaves the previous report in place.
             If Not oReport Is Nothing Then
+                If Me.CrystalReportViewer1.ReportSource IsNot Nothing Then CType(Me.CrystalReportViewer1.ReportSource, IDisposable).Dispose()
                 Me.CrystalReportViewer1.ReportSource = oReport
             End If
 
@@ -242,8 +243,7 @@ Public Class ctlReportFieldRecoAccuracyPerDay
             oCommand.CommandText = sSQL
             oCommand.Connection = oConnection
 
-            ' Errors while reading are swallowed, so the combo keeps whatever names were read
-            ' before the error.
+            ' An error while reading is shown, and the combo keeps the names read before it.
             oReader = oCommand.ExecuteReader(System.Data.CommandBehavior.Default)
 
             Try
@@ -255,6 +255,7 @@ Public Class ctlReportFieldRecoAccuracyPerDay
 
                 End If
             Catch ex As Exception
+                MessageBox.Show(ex.Message, m_IOEM.MsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Error)
             Finally
                 oReader.Close()
             End Try

@@ -68,6 +68,7 @@ Public Class ctlReportRecoAccuracyGrouped
             sSql = GetSQL(eReportType.ReportH_RecoAccuracyGrouped)
         Catch ex As Exception
             MessageBox.Show(ex.Message, m_IOEM.MsgBoxTitle, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error)
+            Exit Sub
         End Try
 
         ' The condition names the T_AvgDocGrp Month and Year columns, so the query must expose
@@ -81,6 +82,7 @@ Public Class ctlReportRecoAccuracyGrouped
             Dim oReportDocument As ReportDocument = SetupReport(m_oConnection, eReportType.ReportH_RecoAccuracyGrouped, sSql)
 
             ' If SetupReport throws, the viewer keeps whatever report it showed before.
+            If CrystalReportViewer1.ReportSource IsNot Nothing Then CType(CrystalReportViewer1.ReportSource, IDisposable).Dispose()
             CrystalReportViewer1.ReportSource = oReportDocument
         Catch ex As Exception
             MessageBox.Show(ex.Message, m_IOEM.MsgBoxTitle, System.Windows.Forms.MessageBoxButtons.OK, System.Windows.Forms.MessageBoxIcon.Error)

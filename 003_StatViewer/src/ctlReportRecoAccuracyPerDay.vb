@@ -107,6 +107,7 @@ Public Class ctlReportRecoAccuracyPerDay
 
             ' A Nothing report also keeps the previous one, so ReportLoaded can still be True.
             If Not oReport Is Nothing Then
+                If Me.CrystalReportViewer1.ReportSource IsNot Nothing Then CType(Me.CrystalReportViewer1.ReportSource, IDisposable).Dispose()
                 Me.CrystalReportViewer1.ReportSource = oReport
             End If
 

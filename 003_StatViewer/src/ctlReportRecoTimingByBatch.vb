@@ -60,6 +60,8 @@ Public Class ctlReportRecoTimingByBatch
     lblHeader.Enabled = True
 
     Try
+      ' The previous connection's report is dropped first, so a failed setup shows none.
+      CrystalReportViewer1.ReportSource = Nothing
       'get the SQL for the report
       Dim sSQL As String
       sSQL = GetSQL(eReportType.ReportA_RecoTimingByBatch)
@@ -68,13 +70,11 @@ Public Class ctlReportRecoTimingByBatch
 
       'SetupReport will return Nothing if there is no data for this report!
       If oReport IsNot Nothing Then
-        ' With no data the previous report stays in the viewer, so ReportLoaded can remain true
-        ' after a connection change.
         CrystalReportViewer1.ReportSource = oReport
       End If
 
     Catch ex As Exception
-      ' Errors are shown here and not rethrown; the viewer keeps whatever report it already had.
+      ' Errors are shown here and not rethrown; the viewer is left empty.
       MessageBox.Show(ex.Message, m_IOEM.MsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Error)
     End Try
 

@@ -322,21 +322,24 @@ Module modStatistics
                 ' When the same file is already open, it is kept open and nothing changes.
                 If m_oStatDB.DBFilename <> sFolderPath & "\StatDB.mdb" Then
                     m_oStatDB.Close()
-                    m_oStatDB = New StatisticDatabase(StatisticDatabase.eDBType.MSAccess)
-                    m_oStatDB.Open(sFolderPath & "\StatDB.mdb")
+                    ' Kept only once opened, so a file that cannot be opened leaves none loaded.
+                    m_oStatDB = Nothing
+                    Dim oStatDB As New StatisticDatabase(StatisticDatabase.eDBType.MSAccess)
+                    oStatDB.Open(sFolderPath & "\StatDB.mdb")
+                    m_oStatDB = oStatDB
                     m_iDbType = StatisticDatabase.eDBType.MSAccess
                 End If
             Else
-                m_oStatDB = New StatisticDatabase(StatisticDatabase.eDBType.MSAccess)
-                m_oStatDB.Open(sFolderPath & "\StatDB.mdb")
+                Dim oStatDB As New StatisticDatabase(StatisticDatabase.eDBType.MSAccess)
+                oStatDB.Open(sFolderPath & "\StatDB.mdb")
+                m_oStatDB = oStatDB
                 m_iDbType = StatisticDatabase.eDBType.MSAccess
             End If
         End If
     End Sub
 
     ''' <summary>
-    ''' Any current database is closed first. If Open then throws, m_oStatDB already refers to the
-    ''' new object while m_iDbType keeps its old value.
+    ''' Any current database is closed first. If Open then throws, no database stays loaded.
     ''' </summary>
     Friend Sub LoadStatDBSql(ByVal sConnectionString As String)
         Try
@@ -348,6 +351,7 @@ Module modStatistics
             m_oStatDB.Open(sConnectionString)
             m_iDbType = StatisticDatabase.eDBType.OLEDB
         Catch ex As Exception
+            m_oStatDB = Nothing
             ' Only the message is carried on. The original exception type and stack trace are
             ' lost.
             Throw New Exception(ex.Message)
@@ -389,7 +393,7 @@ Module modStatistics
 
         'Then try if a file exists, if not try in the old way
         If Not IO.File.Exists(sFilePath) Then
-            sFilePath = sFilePath.Replace("\" & language & "\", "\")
+            sFilePath = sFilePath.Remove(sFilePath.LastIndexOf("\" & language & "\"), language.Length + 1)
         End If
 
         'If we have a file to open then open it
@@ -438,8 +442,9 @@ Module modStatistics
             Next
 
 
+            Dim oReport As ReportDocument = Nothing
             Try
-                Dim oReport As ReportDocument = GetReportFile(eReport)
+                oReport = GetReportFile(eReport)
 
                 'Setup the Report
                 Dim dataAdapter As OleDbDataAdapter = New OleDbDataAdapter()
@@ -464,6 +469,7 @@ Module modStatistics
             Catch ex As Exception
                 ' Any failure is shown to the user and turns into Nothing, so callers must check
                 ' the result.
+                If oReport IsNot Nothing Then oReport.Dispose()
                 MessageBox.Show(ex.Message, m_IOEM.MsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Error)
                 Return Nothing
             End Try

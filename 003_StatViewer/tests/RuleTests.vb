@@ -21,6 +21,8 @@ Public Class RuleTests
         ' A server connection string whose catalog does not exist.
         Dim sConnectionString As String = "Provider=SQLOLEDB;Data Source=" & MakeStatDBFolder() & ";Initial Catalog=Missing"
         Assert.Contains(sConnectionString, Assert.Throws(Of Exception)(Sub() LoadStatDBSql(sConnectionString)).Message)
+        ' No database stays loaded after a refused one.
+        Assert.False(IsDBValid())
     End Sub
 
     <Fact>
@@ -48,6 +50,20 @@ Public Class RuleTests
             Answer(Of dlgMonthYearSelection)(Sub(d) sShown = d.uneMonth.Text & "/" & d.uneYear.Text, Sub() oSelection.chkFrom.Checked = True)
             Assert.Equal(Now.Month & "/" & Now.Year, sShown)
             Assert.Equal({Now.Month, Now.Year}, {oSelection.FromMonth, oSelection.FromYear})
+        End Using
+    End Sub
+
+    <Fact>
+    Public Sub MonthYearSelectionUnchecksARefusedBound()
+        ' A bound on the wrong side of the other is refused and its box unchecked, so only the other bound filters.
+        Using oSelection As New ctlMonthYearSelection
+            SelectMonth(oSelection, False, 3, 2026)
+            AnswerMessage(Sub() SelectMonth(oSelection, True, 5, 2026))
+            Assert.Equal(" WHERE (Y < 2026 OR (Y = 2026 AND M <= 3))", oSelection.GetCondition("M", "Y"))
+            oSelection.chkTo.Checked = False
+            SelectMonth(oSelection, True, 5, 2026)
+            AnswerMessage(Sub() SelectMonth(oSelection, False, 4, 2026))
+            Assert.Equal(" WHERE ((Y > 2026 OR (Y = 2026 AND M >= 5)))", oSelection.GetCondition("M", "Y"))
         End Using
     End Sub
 

@@ -71,6 +71,22 @@ Friend Module TestDatabase
         End Using
     End Sub
 
+    ''' <summary>Runs oAct and answers OK to the message box it shows.</summary>
+    Friend Sub AnswerMessage(ByVal oAct As Action)
+        If m_IOEM Is Nothing Then m_IOEM = New Galtarix.OEM.OemInfo().InitStatisticalViewerResources(Path.GetTempPath())
+        Using oTimer As New Timer With {.Interval = 50}
+            AddHandler oTimer.Tick,
+                Sub()
+                    Dim oBox As Form = Application.OpenForms.Cast(Of Form)().FirstOrDefault(Function(f) f.Visible AndAlso f.GetType().Name = "MessageBoxForm")
+                    If oBox Is Nothing Then Return
+                    oTimer.Stop()
+                    oBox.DialogResult = DialogResult.OK
+                End Sub
+            oTimer.Start()
+            oAct()
+        End Using
+    End Sub
+
     ''' <summary>Checks a date selection's box and accepts the range in dlgDateSelection.</summary>
     Friend Sub SelectDates(ByVal oSelection As ctlDateSelection, ByVal dtFrom As Date, ByVal dtTo As Date)
         Answer(Of dlgDateSelection)(Sub(d)
