@@ -4,7 +4,6 @@ using Galtarix.Cascade.Project;
 using Galtarix.Cascade.XDoc;
 using Galtarix.Mailroom.Logger;
 using CscXDocInfo = Galtarix.Cascade.XDoc.CscXDocInfo;
-using ICscXDocInfo = Galtarix.Cascade.XDoc.ICscXDocInfo;
 
 
 namespace Galtarix.Mailroom.BatchEditing.Templates
@@ -46,7 +45,7 @@ namespace Galtarix.Mailroom.BatchEditing.Templates
             //Bug 232377 - Using this template it is still possible to change the class to the existing
             //			   class and it will result re-setting ClassScripts that already created.
             //  Hence, it is necessary to check the class name.
-            if (newClassName == ((ICscXDocInfo)xDocInfo).ExtractionClass)
+            if (newClassName == xDocInfo.ExtractionClass)
             {
                 return false;
             }
@@ -63,7 +62,7 @@ namespace Galtarix.Mailroom.BatchEditing.Templates
                 }
             }
 
-            var rootXFolder = ((ICscXDocInfo)xDocInfo).GetRootFolder();
+            var rootXFolder = xDocInfo.GetRootFolder();
 
             // The project script runs with folder access denied, so it cannot change the folder
             // while the class change is pending.
@@ -77,7 +76,7 @@ namespace Galtarix.Mailroom.BatchEditing.Templates
             // An empty name, the document's own class (a handler or the script may have renamed
             // it to that) or one with no class in the project returns false with nothing changed.
             if (string.IsNullOrEmpty(newClassName) ||
-                newClassName == ((ICscXDocInfo)xDocInfo).ExtractionClass ||
+                newClassName == xDocInfo.ExtractionClass ||
                 _cscProject.get_ClassByName(newClassName) == null)
             {
                 return false;
@@ -86,7 +85,7 @@ namespace Galtarix.Mailroom.BatchEditing.Templates
             try
             {
                 // Read before the change so the after-events receive the class the document had.
-                var originalClassName = ((ICscXDocInfo)xDocInfo).ExtractionClass;
+                var originalClassName = xDocInfo.ExtractionClass;
                 rootXFolder.ExecuteWithFolderAccessDenied(() => ChangeClassActionImpl(xDocInfo, newClassName, isClassSuggested, isClassConfident));
                 AfterClassChanged?.Invoke(xDocInfo, originalClassName);
 

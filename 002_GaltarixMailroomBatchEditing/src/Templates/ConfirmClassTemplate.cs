@@ -4,7 +4,6 @@ using Galtarix.Cascade.XDoc;
 using Galtarix.Mailroom.Logger;
 using Galtarix.Cascade.Extensions;
 using CscXDocInfo = Galtarix.Cascade.XDoc.CscXDocInfo;
-using ICscXDocInfo = Galtarix.Cascade.XDoc.ICscXDocInfo;
 
 namespace Galtarix.Mailroom.BatchEditing.Templates
 {
@@ -47,7 +46,7 @@ namespace Galtarix.Mailroom.BatchEditing.Templates
                     return false;
                 }
             }
-            var rootXFolder = ((ICscXDocInfo)xDocInfo).GetRootFolder();
+            var rootXFolder = xDocInfo.GetRootFolder();
 
             // The project script runs with folder access denied and can only cancel the
             // confirmation.

@@ -3,7 +3,6 @@ using Galtarix.Cascade.Extensions;
 using Galtarix.Cascade.Project;
 using Galtarix.Cascade.XDoc;
 using CscXDocInfo = Galtarix.Cascade.XDoc.CscXDocInfo;
-using ICscXDocInfo = Galtarix.Cascade.XDoc.ICscXDocInfo;
 using CscXFolder = Galtarix.Cascade.XDoc.CscXFolder;
 
 namespace Galtarix.Mailroom.BatchEditing.Templates
@@ -64,7 +63,7 @@ namespace Galtarix.Mailroom.BatchEditing.Templates
                 }
             }
 
-            var rootXFolder = ((ICscXDocInfo)xDocInfo).GetRootFolder();
+            var rootXFolder = xDocInfo.GetRootFolder();
             rootXFolder.ExecuteWithFolderAccessDenied(() => RaiseEventBeforeCopyDocument(xDocInfo, ref suggestedClassname, ref cancel));
             if (cancel)
             {

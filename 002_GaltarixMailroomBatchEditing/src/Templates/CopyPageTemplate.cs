@@ -248,7 +248,7 @@ namespace Galtarix.Mailroom.BatchEditing.Templates
             {
                 try
                 {
-                    _cscProject.RaiseEventBeforeCopyPage((Cascade.Project.CscXDocInfo)(object)toXDocInfo, toPageIndex, (Cascade.Project.CscXDocInfo)(object)fromXDocInfo, fromPageIndex, ref localCancel);
+                    _cscProject.RaiseEventBeforeCopyPage((Cascade.Project.CscXDocInfo)toXDocInfo, toPageIndex, (Cascade.Project.CscXDocInfo)fromXDocInfo, fromPageIndex, ref localCancel);
                 }
                 catch (Exception ex)
                 {
@@ -272,7 +272,7 @@ namespace Galtarix.Mailroom.BatchEditing.Templates
             {
                 try
                 {
-                    _cscProject.RaiseEventAfterCopyPage((Cascade.Project.CscXDocInfo)(object)toXDocInfo, toPageIndex, (Cascade.Project.CscXDocInfo)(object)fromXDocInfo, fromPageIndex);
+                    _cscProject.RaiseEventAfterCopyPage((Cascade.Project.CscXDocInfo)toXDocInfo, toPageIndex, (Cascade.Project.CscXDocInfo)fromXDocInfo, fromPageIndex);
                 }
                 catch (Exception ex)
                 {

@@ -97,7 +97,7 @@ namespace Galtarix.Mailroom.BatchEditing.Templates
             try
             {
                 string message = $"CopyPageToNewDocument {xDocInfo.GlobalIndex} from pageIndex = {pageIndex} to index {toIndexInFolder} in folder{toXFolder.GlobalIndex}: ";
-                rootXFolder.ExecuteWithFullFolderAccess(() => ExecuteWithStartEndDebugLog(() => cscScriptBatch.CopyPageToNewDocumentTo((Cascade.Project.CscXDocInfo)(object)xDocInfo, pageIndex, (Cascade.Project.CscXFolder)(object)toXFolder, toIndexInFolder), _className, nameof(Execute), message));
+                rootXFolder.ExecuteWithFullFolderAccess(() => ExecuteWithStartEndDebugLog(() => cscScriptBatch.CopyPageToNewDocumentTo((Cascade.Project.CscXDocInfo)xDocInfo, pageIndex, (Cascade.Project.CscXFolder)toXFolder, toIndexInFolder), _className, nameof(Execute), message));
 
                 // The new document is read back by its insert position. This relies on the copy
                 // inserting exactly at toIndexInFolder.
@@ -130,7 +130,7 @@ namespace Galtarix.Mailroom.BatchEditing.Templates
                 {
                     // The undo deletes by position, so it assumes nothing has been inserted before
                     // toIndexInFolder since the copy.
-                    rootXFolder.ExecuteWithFullFolderAccess(() => ExecuteWithStartEndDebugLog(() => cscScriptBatch.DeleteDocument((Cascade.Project.CscXFolder)(object)toXFolder, toIndexInFolder), _className, nameof(Execute), "Delete document."));
+                    rootXFolder.ExecuteWithFullFolderAccess(() => ExecuteWithStartEndDebugLog(() => cscScriptBatch.DeleteDocument((Cascade.Project.CscXFolder)toXFolder, toIndexInFolder), _className, nameof(Execute), "Delete document."));
                     throw;
                 }
 
@@ -162,7 +162,7 @@ namespace Galtarix.Mailroom.BatchEditing.Templates
             {
                 try
                 {
-                    _cscProject.RaiseEventBeforeCopyPageToNewDocument((Cascade.Project.CscXDocInfo)(object)pXDocInfo, pageIndex, ref localSuggestedClassName, ref localCancel);
+                    _cscProject.RaiseEventBeforeCopyPageToNewDocument((Cascade.Project.CscXDocInfo)pXDocInfo, pageIndex, ref localSuggestedClassName, ref localCancel);
                 }
                 catch (Exception ex)
                 {
@@ -186,7 +186,7 @@ namespace Galtarix.Mailroom.BatchEditing.Templates
             {
                 try
                 {
-                    _cscProject.RaiseEventAfterCopyPageToNewDocument((Cascade.Project.CscXDocInfo)(object)xDocInfo, pageIndex, (Cascade.Project.CscXDocInfo)(object)newXDocInfo);
+                    _cscProject.RaiseEventAfterCopyPageToNewDocument((Cascade.Project.CscXDocInfo)xDocInfo, pageIndex, (Cascade.Project.CscXDocInfo)newXDocInfo);
                 }
                 catch (Exception ex)
                 {
