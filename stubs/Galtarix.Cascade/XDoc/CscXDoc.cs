@@ -56,13 +56,7 @@ namespace Galtarix.Cascade.XDoc
     {
     }
 
-    public interface ICscXDocInfo
-    {
-        string ExtractionClass { get; }
-        CscXFolder GetRootFolder();
-    }
-
-    public class CscXDocInfo : ICscXDocInfo, Project.CscXDocInfo
+    public class CscXDocInfo : Project.CscXDocInfo
     {
         private readonly CscXDocument _xDocument;
 
