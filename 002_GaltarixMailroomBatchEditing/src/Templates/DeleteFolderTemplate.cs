@@ -85,7 +85,7 @@ namespace Galtarix.Mailroom.BatchEditing.Templates
         #endregion
 
         #region Abstract methods
-        public abstract void DeleteFolderActionImpl(Galtarix.Cascade.Project.CscXFolder xFolderFolder, int folderIndex);
+        public abstract void DeleteFolderActionImpl(Galtarix.Cascade.Project.CscXFolder xFolder, int folderIndex);
         #endregion
 
         #region Methods

@@ -179,14 +179,14 @@ namespace Galtarix.Mailroom.BatchEditing.Templates
                 }
             }
             
-            string message1 = string.Empty;
+            string actionMessage = string.Empty;
             // The rotation itself is outside the try block, so its exceptions go straight to the
             // caller without ThrowErrorWithLog.
             ExecuteWithStartEndDebugLog(() =>
             {
                 rootXFolder.ExecuteWithFullFolderAccess(() =>
                 {
-                    message1 = $"Page rotated at position {pageIndex}.";
+                    actionMessage = $"Page rotated at position {pageIndex}.";
                     _cscProject.GetScriptBatch().RotatePage(xDocInfo, rotation, pageIndex);
                 });
             }, _className, "Execute", "RotatePage");
