@@ -204,7 +204,7 @@ namespace Galtarix.Mailroom.BatchEditing.Templates
 
             try
             {
-                SortedList<int, CscXDocInfo> docsToRemove = new SortedList<int, CscXDocInfo>();
+                SortedList<int, CscXDocInfo> docsToKeep = new SortedList<int, CscXDocInfo>();
                 // Pages are moved in reverse and each is inserted at position 0, so the new
                 // document keeps the list order, e.g. pages A,B,C arrive as C, then B,C, then
                 // A,B,C.
@@ -219,15 +219,15 @@ namespace Galtarix.Mailroom.BatchEditing.Templates
                     {
                         // A document first seen with several pages may reach one page later in the
                         // loop, so it is taken off the keep list before being deleted.
-                        if (docsToRemove.ContainsKey(oldXDocInfo.GlobalIndex))
+                        if (docsToKeep.ContainsKey(oldXDocInfo.GlobalIndex))
                         {
-                            docsToRemove.Remove(oldXDocInfo.GlobalIndex);
+                            docsToKeep.Remove(oldXDocInfo.GlobalIndex);
                         }
                         FireBeforeRemoveXDocInfoEvent(BeforeRemoveXDocInfo, oldXDocInfo, nameof(Execute));
                     }
-                    else if (!docsToRemove.ContainsKey(oldXDocInfo.GlobalIndex))
+                    else if (!docsToKeep.ContainsKey(oldXDocInfo.GlobalIndex))
                     {
-                        docsToRemove.Add(oldXDocInfo.GlobalIndex, oldXDocInfo);
+                        docsToKeep.Add(oldXDocInfo.GlobalIndex, oldXDocInfo);
                     }
 
                     // Page indexes inside a source document stay correct because pages are taken
@@ -246,7 +246,7 @@ namespace Galtarix.Mailroom.BatchEditing.Templates
 
                 // Only source documents that still hold pages are validated and renamed;
                 // SortedList visits them by global index.
-                foreach (var doc in docsToRemove)
+                foreach (var doc in docsToKeep)
                 {
                     _validationStrategy.Execute(_cscProject, doc.Value);
                     RequestRenameXDocument(RenameXDocument, DeleteXDocument, doc.Value, Operation.Create, BatchOperationInfo.Document);
@@ -265,7 +265,7 @@ namespace Galtarix.Mailroom.BatchEditing.Templates
 
                 rootXFolder.ExecuteWithFolderAccessDenied(() => { RaiseEventAfterCreateDocument(localCreatedXDocInfo); });
 
-                foreach (var doc in docsToRemove)
+                foreach (var doc in docsToKeep)
                 {
                     FireSaveDocumentEvent(SaveXDocument, doc.Value);
                     RequestQueryUnloadDocumentEvent(QueryUnloadXDocument, doc.Value);

@@ -144,14 +144,14 @@ namespace Galtarix.Mailroom.BatchEditing.Templates
             return true;
         }
 
-        private void RaiseEventBeforeMoveFolder(CscXFolder xFolder, CscXFolder toXFolder, int toDocIndexInFolder, CscXFolder fromXFolder, int fromDocIndexInFolder, ref bool cancel)
+        private void RaiseEventBeforeMoveFolder(CscXFolder xFolder, CscXFolder toXFolder, int toIndexInFolder, CscXFolder fromXFolder, int fromIndexInFolder, ref bool cancel)
         {
             var localCancel = cancel;
             ExecuteWithStartEndDebugLog(() =>
             {
                 try
                 {
-                    _cscProject.RaiseEventBeforeMoveFolder(xFolder, toXFolder, toDocIndexInFolder, fromXFolder, fromDocIndexInFolder, ref localCancel);
+                    _cscProject.RaiseEventBeforeMoveFolder(xFolder, toXFolder, toIndexInFolder, fromXFolder, fromIndexInFolder, ref localCancel);
                 }
                 catch (Exception ex)
                 {
@@ -163,13 +163,13 @@ namespace Galtarix.Mailroom.BatchEditing.Templates
             cancel = localCancel;
         }
 
-        private void RaiseEventAfterMoveFolder(CscXFolder xFolder, CscXFolder toXFolder, int toDocIndexInFolder, CscXFolder fromXFolder, int fromDocIndexInFolder)
+        private void RaiseEventAfterMoveFolder(CscXFolder xFolder, CscXFolder toXFolder, int toIndexInFolder, CscXFolder fromXFolder, int fromIndexInFolder)
         {
             ExecuteWithStartEndDebugLog(() =>
             {
                 try
                 {
-                    _cscProject.RaiseEventAfterMoveFolder(xFolder, toXFolder, toDocIndexInFolder, fromXFolder, fromDocIndexInFolder);
+                    _cscProject.RaiseEventAfterMoveFolder(xFolder, toXFolder, toIndexInFolder, fromXFolder, fromIndexInFolder);
                 }
                 catch (Exception ex)
                 {
