@@ -108,11 +108,9 @@ namespace Galtarix.Mailroom.BatchEditing.Templates
                             // When two indexes are the same MoveDocument call doesn't
                             // actually move any document. It also doesn't send any error messages.
                             // Therefore must adjust index to avoid issue.
-                            var adjToIndexInFolder = toDocIndexInFolder;
-                            --adjToIndexInFolder;
-                            // The adjusted value is written back to the captured parameter, so
-                            // after-handlers and the script event receive the adjusted index.
-                            toDocIndexInFolder = adjToIndexInFolder;
+                            // The captured parameter itself is adjusted, so after-handlers and
+                            // the script event receive the adjusted index.
+                            --toDocIndexInFolder;
                         }
 
                         actionMessage = $"MoveDocument in folder '{fromXFolder.GlobalIndex}' from position {fromDocIndexInFolder}' to position '{toDocIndexInFolder}'.";
