@@ -115,11 +115,11 @@ Public Class ctlReportAccuracyByField
 
 #Region "Methods"
 
-    Private Sub ctlReportAccuracyByBatch_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub ctlReportAccuracyByField_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         RefreshUltraLabel(Me.lblHeader)
     End Sub
 
-    Private Sub ctlReportAccuracyByBatch_SystemColorsChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.SystemColorsChanged
+    Private Sub ctlReportAccuracyByField_SystemColorsChanged(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles Me.SystemColorsChanged
         RefreshUltraLabel(Me.lblHeader)
     End Sub
 

@@ -94,12 +94,12 @@ Public Class ctlReportAccuracyByGroup
         End Try
     End Sub
 
-    Private Sub ctlReportAccuracyByBatch_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub ctlReportAccuracyByGroup_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         ' Label colors are reapplied on load and when system colors change.
         Galtarix.Shared.Colorize.RefreshUltraLabel(lblHeader)
     End Sub
 
-    Private Sub ctlReportAccuracyByBatch_SystemColorsChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.SystemColorsChanged
+    Private Sub ctlReportAccuracyByGroup_SystemColorsChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.SystemColorsChanged
         Galtarix.Shared.Colorize.RefreshUltraLabel(lblHeader)
     End Sub
 

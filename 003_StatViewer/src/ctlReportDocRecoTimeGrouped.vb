@@ -87,7 +87,7 @@ Public Class ctlReportDocRecoTimeGrouped
         End Try
     End Sub
 
-    Private Sub ctlReportAccuracyByBatch_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub ctlReportDocRecoTimeGrouped_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 
         Colorize.RefreshUltraLabel(lblHeader)
 
@@ -101,7 +101,7 @@ Public Class ctlReportDocRecoTimeGrouped
 
     End Sub
 
-    Private Sub ctlReportAccuracyByBatch_SystemColorsChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.SystemColorsChanged
+    Private Sub ctlReportDocRecoTimeGrouped_SystemColorsChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.SystemColorsChanged
 
         Colorize.RefreshUltraLabel(lblHeader)
 

@@ -130,11 +130,11 @@ Public Class ctlReportDocRecoTimePerDay
             MessageBox.Show(e.Message, m_IOEM.MsgBoxTitle, MessageBoxButtons.OK, MessageBoxIcon.Error)
         End Try
     End Sub
-    Private Sub ctlReportAccuracyByBatch_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub ctlReportDocRecoTimePerDay_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Colorize.RefreshUltraLabel(lblHeader)
     End Sub
 
-    Private Sub ctlReportAccuracyByBatch_SystemColorsChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.SystemColorsChanged
+    Private Sub ctlReportDocRecoTimePerDay_SystemColorsChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.SystemColorsChanged
         Colorize.RefreshUltraLabel(lblHeader)
     End Sub
 #Region " IRefresh "

@@ -57,14 +57,14 @@ Public Class ctlReportDocumentVolumeByGroup
         End Try
     End Sub
 
-    Private Sub ctlReportDocsByBatchAndSupplier_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub ctlReportDocumentVolumeByGroup_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Galtarix.Shared.Colorize.RefreshUltraLabel(lblHeader)
     End Sub
 
     ''' <summary>
     ''' Re-applied here so the header follows a system colour change made while the control is open.
     ''' </summary>
-    Private Sub ctlReportDocsByBatchAndSupplier_SystemColorsChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.SystemColorsChanged
+    Private Sub ctlReportDocumentVolumeByGroup_SystemColorsChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.SystemColorsChanged
         Galtarix.Shared.Colorize.RefreshUltraLabel(lblHeader)
     End Sub
 

@@ -137,7 +137,7 @@ Public Class ctlReportFieldRecoAccuracyGrouped
 #Region "Form Handling"
 
     ' post: form variables are colorized
-    Private Sub ctlReportAccuracyByBatch_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub ctlReportFieldRecoAccuracyGrouped_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Colorize.RefreshUltraLabel(lblHeader)
 
         ' Starts with the current month as both ends of the range, overriding the designer values.
@@ -149,7 +149,7 @@ Public Class ctlReportFieldRecoAccuracyGrouped
         Colorize.RefreshUltraLabel(lblHeader)
     End Sub
 
-    Private Sub ctlReportAccuracyByBatch_SystemColorsChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.SystemColorsChanged
+    Private Sub ctlReportFieldRecoAccuracyGrouped_SystemColorsChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.SystemColorsChanged
         Colorize.RefreshUltraLabel(lblHeader)
     End Sub
 

@@ -213,11 +213,11 @@ Public Class ctlReportFieldRecoAccuracyPerDay
 
     End Sub
 
-    Private Sub ctlReportAccuracyByBatch_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub ctlReportFieldRecoAccuracyPerDay_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Colorize.RefreshUltraLabel(lblHeader)
     End Sub
 
-    Private Sub ctlReportAccuracyByBatch_SystemColorsChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.SystemColorsChanged
+    Private Sub ctlReportFieldRecoAccuracyPerDay_SystemColorsChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.SystemColorsChanged
         Colorize.RefreshUltraLabel(lblHeader)
     End Sub
 

@@ -93,7 +93,7 @@ Public Class ctlReportRecoAccuracyGrouped
 
 #Region "Event handlers"
 
-    Private Sub ctlReportAccuracyByBatch_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
+    Private Sub ctlReportRecoAccuracyGrouped_Load(ByVal sender As System.Object, ByVal e As System.EventArgs) Handles MyBase.Load
         Colorize.RefreshUltraLabel(lblHeader)
 
         ' On load both ends of the range become the current month, replacing the designer
@@ -104,7 +104,7 @@ Public Class ctlReportRecoAccuracyGrouped
         CtlMonthYearSelection1.FromMonth = Now.Month
     End Sub
 
-    Private Sub ctlReportAccuracyByBatch_SystemColorsChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.SystemColorsChanged
+    Private Sub ctlReportRecoAccuracyGrouped_SystemColorsChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles Me.SystemColorsChanged
         Colorize.RefreshUltraLabel(lblHeader)
     End Sub
 

@@ -116,11 +116,11 @@ Public Class ctlReportRecoAccuracyPerDay
 		End Try
 	End Sub
 
-	Private Sub ctlReportAccuracyByBatch_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
+	Private Sub ctlReportRecoAccuracyPerDay_Load(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.Load
 		Colorize.RefreshUltraLabel(lblHeader)
 	End Sub
 
-	Private Sub ctlReportAccuracyByBatch_SystemColorsChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.SystemColorsChanged
+	Private Sub ctlReportRecoAccuracyPerDay_SystemColorsChanged(ByVal sender As Object, ByVal e As System.EventArgs) Handles MyBase.SystemColorsChanged
 		Colorize.RefreshUltraLabel(lblHeader)
 	End Sub
 

@@ -82,12 +82,12 @@ Public Class ctlReportRecoTimingByBatch
 #End Region
 
 #Region "Form Events"
-  Private Sub ctlReportBatchTiming_Load(ByVal sender As Object, ByVal e As System.EventArgs) _
+  Private Sub ctlReportRecoTimingByBatch_Load(ByVal sender As Object, ByVal e As System.EventArgs) _
   Handles MyBase.Load
     Colorize.RefreshUltraLabel(lblHeader)
   End Sub
 
-  Private Sub ctlReportBatchTiming_SystemColorsChanged(ByVal sender As Object, ByVal e As System.EventArgs) _
+  Private Sub ctlReportRecoTimingByBatch_SystemColorsChanged(ByVal sender As Object, ByVal e As System.EventArgs) _
   Handles MyBase.SystemColorsChanged
     ' Recolour the header when system colours change, since Load runs only once.
     Colorize.RefreshUltraLabel(lblHeader)
