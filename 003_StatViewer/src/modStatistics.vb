@@ -222,11 +222,11 @@ Module modStatistics
     End Function
 
     Friend Function GetXMLReportName(ByVal ReportType As eReportType) As String
-        Dim tmp As String = GetReportFileName(ReportType)
-        If tmp IsNot Nothing Then
+        Dim sFileName As String = GetReportFileName(ReportType)
+        If sFileName IsNot Nothing Then
             ' Replaces the last three characters, so AccuracyByBatch.rpt becomes
             ' AccuracyByBatch.xml. This relies on the file names keeping a three-letter extension.
-            Return tmp.Substring(0, tmp.Length - 3) & "xml"
+            Return sFileName.Substring(0, sFileName.Length - 3) & "xml"
         End If
         Return Nothing
     End Function
