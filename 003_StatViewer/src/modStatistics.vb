@@ -455,11 +455,9 @@ Module modStatistics
                 Dim dataSet As DataSet = New DataSet()
                 dataAdapter.Fill(dataSet)
 
-                Dim TableName As String = GetReportDataSetName(eReport)
-
                 ' The data set takes the template name without extension, for example
                 ' "AccuracyByBatch".
-                dataSet.DataSetName = TableName
+                dataSet.DataSetName = GetReportDataSetName(eReport)
 
                 oReport.SetDataSource(dataSet)
                 ' The parsed server value is passed as both the server name and the database name.
