@@ -127,16 +127,16 @@ Partial Class ctlReportRecoAccuracyGrouped
         Me.CtlMonthYearSelection1.Dock = CType(resources.GetObject("CtlMonthYearSelection1.Dock"), System.Windows.Forms.DockStyle)
         Me.CtlMonthYearSelection1.Enabled = CType(resources.GetObject("CtlMonthYearSelection1.Enabled"), Boolean)
         Me.CtlMonthYearSelection1.Font = CType(resources.GetObject("CtlMonthYearSelection1.Font"), System.Drawing.Font)
-        Me.CtlMonthYearSelection1.FromMonth = CType(6, Short)
-        Me.CtlMonthYearSelection1.FromYear = CType(2006, Short)
+        Me.CtlMonthYearSelection1.FromMonth = 6
+        Me.CtlMonthYearSelection1.FromYear = 2006
         Me.CtlMonthYearSelection1.ImeMode = CType(resources.GetObject("CtlMonthYearSelection1.ImeMode"), System.Windows.Forms.ImeMode)
         Me.CtlMonthYearSelection1.Location = CType(resources.GetObject("CtlMonthYearSelection1.Location"), System.Drawing.Point)
         Me.CtlMonthYearSelection1.Name = "CtlMonthYearSelection1"
         Me.CtlMonthYearSelection1.RightToLeft = CType(resources.GetObject("CtlMonthYearSelection1.RightToLeft"), System.Windows.Forms.RightToLeft)
         Me.CtlMonthYearSelection1.Size = CType(resources.GetObject("CtlMonthYearSelection1.Size"), System.Drawing.Size)
         Me.CtlMonthYearSelection1.TabIndex = CType(resources.GetObject("CtlMonthYearSelection1.TabIndex"), Integer)
-        Me.CtlMonthYearSelection1.ToMonth = CType(6, Short)
-        Me.CtlMonthYearSelection1.ToYear = CType(2006, Short)
+        Me.CtlMonthYearSelection1.ToMonth = 6
+        Me.CtlMonthYearSelection1.ToYear = 2006
         Me.CtlMonthYearSelection1.Visible = CType(resources.GetObject("CtlMonthYearSelection1.Visible"), Boolean)
         '
         'ctlReportRecoAccuracyGrouped
