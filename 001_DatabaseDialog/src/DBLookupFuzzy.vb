@@ -1,4 +1,3 @@
-Imports System.Runtime.InteropServices
 Imports Galtarix.Cascade.Project
 Imports Galtarix.Mailroom.Common.DbLookup
 Imports Galtarix.Validation
